@@ -54,29 +54,28 @@ Public Class JobTests
         Assert.Equal({"""first"",""Fail""", """" & sSrc & """,""Fail""", """0"",""0 Success, 2 Fail, 0 error"""}, lsResult)
     End Sub
 
+    ' Runs jobs of one TYPE on a wide and a tall image that it makes and on a missing source; the
+    ' second TYPE is in lower case, which the program also takes.
+    Private Sub AssertThumbJobs(ByVal sType As String, ByVal sWide As String, ByVal sTall As String, ByVal sFormat As String)
+        Run("convert", "-size", "300x200", "gradient:red-blue", sWide)
+        Run("convert", "-size", "100x400", "plasma:", sTall)
+        Dim sExt As String = "_t." & sFormat.ToLower
+        Dim lsResult As String() = RunJobs(
+            String.Format("""{0}"",""{1}"",""{1}{2}"",""64"",""1""", sType, sWide, sExt),
+            String.Format("""{0}"",""{1}"",""{1}{2}"",""64"",""2""", sType.ToLower, sTall, sExt),
+            String.Format("""{0}"",""none"",""none{1}"",""64"",""3""", sType, sExt))
+        Assert.Equal({"""1"",""Success""", """2"",""Success""", """3"",""Fail""", """0"",""2 Success, 1 Fail, 0 error"""}, lsResult)
+        AssertThumb(sWide & sExt, sFormat)
+        AssertThumb(sTall & sExt, sFormat)
+    End Sub
+
     <Fact>
     Public Sub BmpJobsWriteThumbnailsThroughMagickImage()
-        Run("convert", "-size", "300x200", "gradient:red-blue", "wide.bmp")
-        Run("convert", "-size", "100x400", "plasma:", "tall.bmp")
-        Dim lsResult As String() = RunJobs(
-            """BMP"",""wide.bmp"",""wide_t.bmp"",""64"",""1""",
-            """bmp"",""tall.bmp"",""tall_t.bmp"",""64"",""2""",
-            """BMP"",""none.bmp"",""none_t.bmp"",""64"",""3""")
-        Assert.Equal({"""1"",""Success""", """2"",""Success""", """3"",""Fail""", """0"",""2 Success, 1 Fail, 0 error"""}, lsResult)
-        AssertThumb("wide_t.bmp", "BMP")
-        AssertThumb("tall_t.bmp", "BMP")
+        AssertThumbJobs("BMP", "wide.bmp", "tall.bmp", "BMP")
     End Sub
 
     <Fact>
     Public Sub WinJobsWritePngThumbnailsThroughRSWinThumb()
-        Run("convert", "-size", "300x200", "gradient:yellow-green", "wide.png")
-        Run("convert", "-size", "120x240", "plasma:", "tall.jpg")
-        Dim lsResult As String() = RunJobs(
-            """WIN"",""wide.png"",""wide_t.png"",""64"",""1""",
-            """WIN"",""tall.jpg"",""tall_t.png"",""64"",""2""",
-            """WIN"",""none.jpg"",""none_t.png"",""64"",""3""")
-        Assert.Equal({"""1"",""Success""", """2"",""Success""", """3"",""Fail""", """0"",""2 Success, 1 Fail, 0 error"""}, lsResult)
-        AssertThumb("wide_t.png", "PNG")
-        AssertThumb("tall_t.png", "PNG")
+        AssertThumbJobs("WIN", "wide.png", "tall.jpg", "PNG")
     End Sub
 End Class
