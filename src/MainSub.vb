@@ -53,13 +53,13 @@ Module MainSub
             Dim sID As String
             ' A job line holds five quoted fields: type, source, thumbnail path, size and ID.
             aParam = MatchRegex(sInfo, "\""(.*)\"".*\""(.*)\"".*\""(.*)\"".*\""(.*)\"".*\""(.*)\""", 5)
-            sType = aParam(0).ToUpper
+            sType = UCase(aParam(0))
             sSrc = aParam(1)
             sThumbFile = aParam(2)
             nThumbSize = aParam(3)
             sID = aParam(4)
             ' Without an ID, the source path labels the result line.
-            If sID.Length = 0 Then
+            If Len(sID) = 0 Then
                 sID = sSrc
             End If
             bConv = False

@@ -45,13 +45,15 @@ Public Class JobTests
         Assert.True(CInt(aInfo(1)) <= 64 And CInt(aInfo(2)) <= 64)
     End Sub
 
+    ' A blank line, which holds no five quoted fields, fails as a job of its own and the batch goes on.
     <Fact>
     Public Sub ReportHasOneLinePerJobInOrderAndTheCount()
         Dim sSrc As String = Path.Combine(sDir, "none.png")
         Dim lsResult As String() = RunJobs(
             """XYZ"",""a.png"",""a_t.png"",""64"",""first""",
+            "",
             """PDF"",""" & sSrc & """,""b_t.png"",""64"",""""")
-        Assert.Equal({"""first"",""Fail""", """" & sSrc & """,""Fail""", """0"",""0 Success, 2 Fail, 0 error"""}, lsResult)
+        Assert.Equal({"""first"",""Fail""", """"",""Fail""", """" & sSrc & """,""Fail""", """0"",""0 Success, 3 Fail, 0 error"""}, lsResult)
     End Sub
 
     ' Runs jobs of one TYPE on a wide and a tall image that it makes and on a missing source; the
