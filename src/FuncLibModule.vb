@@ -102,7 +102,8 @@ Module FuncLibModule
             Else
                 Dim idx = dt.Rows.Count
                 Dim dr As DataRow = dt.NewRow
-                For i = 0 To as1.Length - 1
+                ' Fields past the header's last column have no column and are dropped.
+                For i = 0 To Math.Min(as1.Length, dt.Columns.Count) - 1
                     dr(i) = as1(i)
                 Next
                 dt.Rows.Add(dr)
