@@ -86,8 +86,7 @@ Module FuncLibModule
     ''' </summary>
     Public Sub ReadDataTableFromCSV(ByRef dt As DataTable, ByVal sFileName As String)
         Dim lsText As New ArrayList
-        FileToArr(sFileName, lsText)
-        If lsText Is Nothing Then
+        If Not FileToArr(sFileName, lsText) Then
             Exit Sub
         End If
         ' Reset drops the old columns, so the first line read becomes the header again.
