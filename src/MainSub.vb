@@ -78,7 +78,7 @@ Module MainSub
                     bConv = False
             End Select
             sOutText = String.Format("""{0}"",""{1}""", sID, _
-            IIf(bConv, "Success", "Fail")) & Chr(&HD) + Chr(&HA)
+            IIf(bConv, "Success", "Fail")) & vbCrLf
             If sOutFileName <> "" Then
                 StrToFile(sOutFileName, sOutText, True)
             End If
