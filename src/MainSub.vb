@@ -3,15 +3,15 @@ Imports System.Threading.Thread
 Module MainSub
     Private Declare Function RSGetWinThumbPNG Lib "RSWinThumb" (ByVal sInputFileName As String, ByVal sOutputFileName As String, ByVal nSize As Int64) As Boolean
     Public Function ImgConv(ByVal sSrcFile As String, ByVal sDesFile As String, ByVal nSize As Int64) As Boolean
-        Dim sFun As String
+        Dim sResult As String
         Dim MagickImage
         Try
             MagickImage = CreateObject("ImageMagickObject.MagickImage.1")
             ' -thumbnail with "128x128" fits the image inside a 128 by 128 box. A non-empty return
             ' is taken as success.
-            sFun = MagickImage.convert(sSrcFile, "-thumbnail", nSize & "x" & nSize, sDesFile)
+            sResult = MagickImage.convert(sSrcFile, "-thumbnail", nSize & "x" & nSize, sDesFile)
             MagickImage = Nothing
-            Return sFun <> ""
+            Return sResult <> ""
         Catch ex As Exception
             MagickImage = Nothing
 
