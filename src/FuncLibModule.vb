@@ -9,7 +9,7 @@ Imports System.Environment
 ''' Helpers for INI access, text files, CSV loading, dialogs, paths and regex captures.
 ''' </summary>
 Module FuncLibModule
-#Region "INI базис"
+#Region "INI"
     Private Declare Function GetPrivateProfileString Lib "kernel32" _
     Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, _
     ByVal lpKeyName As String, ByVal lpDefault As String, _
@@ -42,7 +42,7 @@ Module FuncLibModule
         WriteINI = intReturnCode
     End Function
 #End Region
-#Region "콟콟콟콟콟콟콟콟콟 FILE SUPPORT 콟콟콟콟콟콟콟콟콟콟콟콟"
+#Region "FILE SUPPORT"
 
     ''' <summary>
     ''' Lines are appended to arrList without clearing it first. Returns False for a missing file or
@@ -136,7 +136,7 @@ Module FuncLibModule
         End If
     End Sub
 #End Region
-#Region "콟콟콟콟콟콟콟콟콟콟콟콟콟콟콟콟콟콟콟콟콟콟콟콟콟콟"
+#Region "PATH"
     Public Function GetCompletePath(ByVal sPath As String) As String
         GetCompletePath = sPath
         ' Adds a trailing backslash only when one is missing, so "C:\a" becomes "C:\a\" and
