@@ -20,24 +20,24 @@ Module FuncLibModule
     ByVal lpKeyName As String, ByVal lpString As String, _
     ByVal lpFileName As String) As Integer
     Public Function GetINI(ByVal Section As String, _
-    ByVal AppName As String, ByVal lpDefault As String, ByVal FileName As String) As String
+    ByVal KeyName As String, ByVal lpDefault As String, ByVal FileName As String) As String
         Dim ReturnStr As String
         ReturnStr = ""
         ' The API needs a writable buffer, so 256 spaces are allocated; values longer than 255
         ' characters come back cut short, since the API also writes a terminating null.
         ReturnStr = LSet(ReturnStr, 256)
-        GetPrivateProfileString(Section, AppName, lpDefault, ReturnStr, _
+        GetPrivateProfileString(Section, KeyName, lpDefault, ReturnStr, _
         Len(ReturnStr), FileName)
         ' Only the text before the first null written by the API is the value; the padding after
         ' it is dropped.
         GetINI = Left(ReturnStr, InStr(ReturnStr, Chr(0)) - 1)
     End Function
     '#############################################
-    Public Function WriteINI(ByVal Section As String, ByVal AppName As String, ByVal lpDefault As String, ByVal FileName As String) As Long
+    Public Function WriteINI(ByVal Section As String, ByVal KeyName As String, ByVal lpString As String, ByVal FileName As String) As Long
         Dim intReturnCode As Long
 
         ' The API returns nonzero on success and zero on failure.
-        intReturnCode = WritePrivateProfileString(Section, AppName, lpDefault, FileName)
+        intReturnCode = WritePrivateProfileString(Section, KeyName, lpString, FileName)
 
         WriteINI = intReturnCode
     End Function
