@@ -99,7 +99,6 @@ Module FuncLibModule
                     dt.Columns.Add(as1(i))
                 Next
             Else
-                Dim idx = dt.Rows.Count
                 Dim dr As DataRow = dt.NewRow
                 ' Fields past the header's last column have no column and are dropped.
                 For i = 0 To Math.Min(as1.Length, dt.Columns.Count) - 1
