@@ -93,16 +93,16 @@ Module FuncLibModule
         dt.Reset()
         Dim i As Integer
         For Each sLine As String In lsText
-            Dim as1() As String = Split(sLine, ",")
+            Dim aField() As String = Split(sLine, ",")
             If dt.Columns.Count = 0 Then
-                For i = 0 To as1.Length - 1
-                    dt.Columns.Add(as1(i))
+                For i = 0 To aField.Length - 1
+                    dt.Columns.Add(aField(i))
                 Next
             Else
                 Dim dr As DataRow = dt.NewRow
                 ' Fields past the header's last column have no column and are dropped.
-                For i = 0 To Math.Min(as1.Length, dt.Columns.Count) - 1
-                    dr(i) = as1(i)
+                For i = 0 To Math.Min(aField.Length, dt.Columns.Count) - 1
+                    dr(i) = aField(i)
                 Next
                 dt.Rows.Add(dr)
             End If
