@@ -155,12 +155,12 @@ Module FuncLibModule
         If String.IsNullOrEmpty(sText) Then
             Return sResult
         End If
-        Dim sTmp As System.Text.RegularExpressions.Match
-        sTmp = re.Match(sText)
+        Dim oMatch As System.Text.RegularExpressions.Match
+        oMatch = re.Match(sText)
         ' Groups also holds group 0, the whole match, so a rule with 5 groups gives a count of 6.
-        If sTmp.Success And sTmp.Groups.Count = nGroupCount + 1 Then
+        If oMatch.Success And oMatch.Groups.Count = nGroupCount + 1 Then
             For i As Integer = 0 To sResult.Length - 1
-                sResult(i) = sTmp.Groups(i + 1).ToString
+                sResult(i) = oMatch.Groups(i + 1).ToString
             Next
         End If
         Return sResult
