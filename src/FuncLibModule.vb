@@ -34,12 +34,8 @@ Module FuncLibModule
     End Function
     '#############################################
     Public Function WriteINI(ByVal Section As String, ByVal KeyName As String, ByVal lpString As String, ByVal FileName As String) As Long
-        Dim intReturnCode As Long
-
         ' The API returns nonzero on success and zero on failure.
-        intReturnCode = WritePrivateProfileString(Section, KeyName, lpString, FileName)
-
-        WriteINI = intReturnCode
+        WriteINI = WritePrivateProfileString(Section, KeyName, lpString, FileName)
     End Function
 #End Region
 #Region "FILE SUPPORT"
